@@ -1,0 +1,25 @@
+' Puts a test's own rows into the database that db/setup.sh made, values as parameters.
+Module TestDatabase
+
+    Public Sub Execute(sql As String, ParamArray values() As Object)
+        Using connection As New Npgsql.NpgsqlConnection(Configuration.ConfigurationManager.ConnectionStrings("ConDB_APS").ToString())
+            connection.Open()
+            Using command As New Npgsql.NpgsqlCommand(sql, connection)
+                For i = 0 To values.Length - 1
+                    command.Parameters.AddWithValue("p" & i, values(i))
+                Next
+                command.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    ' Replaces the sender's mapping rows with the given process_name / process_value pairs, in order.
+    Public Sub SetMapping(sender As String, schemaType As String, action As String, ParamArray nameValuePairs() As String)
+        Execute("DELETE FROM eai_transformation_mapping WHERE sender = @p0", sender)
+        For i = 0 To nameValuePairs.Length - 1 Step 2
+            Execute("INSERT INTO eai_transformation_mapping (sender, schema_type, action, process_name, process_value) VALUES (@p0, @p1, @p2, @p3, @p4)",
+                    sender, schemaType, action, nameValuePairs(i), nameValuePairs(i + 1))
+        Next
+    End Sub
+
+End Module
