@@ -33,3 +33,38 @@ CREATE TABLE branch (
 CREATE FUNCTION getbranch(p_branch_code integer) RETURNS SETOF branch AS $$
     SELECT * FROM branch WHERE branch_code = p_branch_code
 $$ LANGUAGE sql;
+
+CREATE FUNCTION usp_EAI_GetTransformationMapping(p_sender text, p_schema_type text, p_action text)
+RETURNS TABLE (process_name text, process_value text) AS $$
+    SELECT * FROM usp_EAI_Select_Outbound_Confirmation(p_sender, p_schema_type, p_action)
+$$ LANGUAGE sql;
+
+-- The senders and bound types that are set up for a salvage response.
+CREATE TABLE eai_salvage_response (
+    sender text NOT NULL,
+    bound_type text NOT NULL,
+    iflag integer NOT NULL
+);
+
+CREATE FUNCTION usp_EAI_CheckForSalvageResponse(p_sender text, p_xml text, p_bound_type text)
+RETURNS TABLE (iFlag integer) AS $$
+    SELECT r.iflag FROM eai_salvage_response r WHERE r.sender = p_sender AND r.bound_type = p_bound_type
+$$ LANGUAGE sql;
+
+-- Process rules, read by the TB* rule (by process name) and the IF* LK and CH rules (by process
+-- value). An empty argument does not narrow the match.
+CREATE TABLE eai_transform_process_rule (
+    process_rule_id serial PRIMARY KEY,
+    sender text NOT NULL,
+    action text NOT NULL,
+    process_name text NOT NULL,
+    process_value text NOT NULL
+);
+
+CREATE FUNCTION usp_EAI_Get_Transform_ProcessRule(p_sender text, p_process_value text, p_action text, p_process_name text)
+RETURNS TABLE (Process_Value text, Process_Name text) AS $$
+    SELECT r.process_value, r.process_name FROM eai_transform_process_rule r
+    WHERE (p_sender = '' OR r.sender = p_sender) AND (p_process_value = '' OR r.process_value = p_process_value)
+      AND (p_action = '' OR r.action = p_action) AND (p_process_name = '' OR r.process_name = p_process_name)
+    ORDER BY r.process_rule_id LIMIT 1
+$$ LANGUAGE sql;

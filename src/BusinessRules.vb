@@ -642,11 +642,9 @@ Public Class BusinessRules
                                 Try
                                     ChildEl = OutputXmlDocument.CreateElement(row("process_value").ToString().Split("/")(Child))
                                     ChildEl.InnerText = FunctionToChooseFunction(InputXmlDocument, row("process_name").ToString())
-                                    ' The leaf goes to the occurrence of the previous segment
-                                    ' whose index equals that segment's position. When that
-                                    ' occurrence does not exist, the swallowed exception skips the
-                                    ' row.
-                                    OutputXmlDocument.GetElementsByTagName((row("process_value").ToString.Split("/")(Child - 1))).Item(Child - 1).AppendChild(ChildEl)
+                                    ' The leaf goes to the one occurrence of the previous segment,
+                                    ' created above.
+                                    OutputXmlDocument.GetElementsByTagName((row("process_value").ToString.Split("/")(Child - 1))).Item(0).AppendChild(ChildEl)
                                 Catch ex As Exception
                                 End Try
                             End If
