@@ -11,7 +11,7 @@ Imports System.Configuration
 Public Class BusinessRules
     Public globalDataset As DataSet
     Public globalAssignmentId As String
-    Dim log As EAI_Utils.clsLog4Net
+    Dim log As New EAI_Utils.clsLog4Net
     Public Shared globalSender As String
 #Region "VENDOR CONFIRMATION"
     Private Flag As Boolean
