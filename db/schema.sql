@@ -68,3 +68,19 @@ RETURNS TABLE (Process_Value text, Process_Name text) AS $$
       AND (p_action = '' OR r.action = p_action) AND (p_process_name = '' OR r.process_name = p_process_name)
     ORDER BY r.process_rule_id LIMIT 1
 $$ LANGUAGE sql;
+
+-- The web page's data: its built-in sample (Default.aspx.vb) is sender ESUR, schema InboundXml,
+-- path Out, branch 746.
+INSERT INTO branch (branch_code, branch_name, branch_phone, branch_address1, branch_address2, branch_city, branch_state, branch_zip)
+VALUES (746, 'Concord', '7045550102', '100 Example Rd', '', 'Concord', 'NC', '280270000');
+
+INSERT INTO eai_transformation_mapping (sender, schema_type, action, process_name, process_value) VALUES
+    ('ESUR', 'InboundXml', 'Out', 'RootNode', 'VendorAssignmentConfirmation'),
+    ('ESUR', 'InboundXml', 'Out', 'Assignment/StockNumber', 'stock_no'),
+    ('ESUR', 'InboundXml', 'Out', 'version', '1.0'),
+    ('ESUR', 'InboundXml', 'Out', 'Assignment/ReferenceNumber', 'REFERENCE_NUMBER'),
+    ('ESUR', 'InboundXml', 'Out', 'Assignment/Vehicle/Year', 'VEH_YEAR'),
+    ('ESUR', 'InboundXml', 'Out', 'Assignment/Vehicle/Vin', 'VIN'),
+    ('ESUR', 'InboundXml', 'Out', 'Assignment/Branch/Name', 'DS*,branch_name'),
+    ('ESUR', 'InboundXml', 'Out', 'Assignment/Branch/Zip', 'ZS*,branch_zip'),
+    ('ESUR', 'InboundXml', 'Out', 'Assignment/AdjusterEmail', 'ADJUSTER_EMAIL');
