@@ -15,7 +15,8 @@ host=$!
 status=000
 for _ in $(seq 90); do
     sleep 2
-    status=$(curl -s -o "$page" -w '%{http_code}' http://127.0.0.1:8080/Default.aspx) && break
+    status=$(curl -s -o "$page" -w '%{http_code}' http://127.0.0.1:8080/Default.aspx) || true
+    [ "$status" = 200 ] && break
 done
 kill "$host"
 wait "$host" || true
