@@ -2,12 +2,11 @@ Public Class ArithmeticRuleTests
 
     <Fact>
     Public Sub MathExpressionAndAdditionFillTheirNodes()
-        SetMapping("T_ARITHMETIC", "InboundXml", "Out",
-                   "Totals/Computed", "MT*,2+3*4",
-                   "Totals/Sum", "AD*,price,tax")
         Dim source = "<root><price>1500.25</price><tax>19.5</tax></root>"
 
-        Dim result = New BusinessRules().TransformVendorConfirmationXml(source, "T_ARITHMETIC", "Out", "1", "InboundXml")
+        Dim result = Confirm("T_ARITHMETIC", source,
+                             "Totals/Computed", "MT*,2+3*4",
+                             "Totals/Sum", "AD*,price,tax")
 
         Assert.Equal("<DispositionStRq><Totals><Computed>14</Computed><Sum>1519.75</Sum></Totals></DispositionStRq>", result)
     End Sub

@@ -6,13 +6,12 @@ Public Class DatabaseRuleTests
         Execute("INSERT INTO eai_transform_process_rule (sender, action, process_name, process_value) VALUES (@p0, @p1, @p2, @p3)", "T_DBRULES", "MAKE", "FORD", "FRD")
         Execute("INSERT INTO eai_transform_process_rule (sender, action, process_name, process_value) VALUES (@p0, @p1, @p2, @p3)", "T_DBRULES", "STATUS", "Sold To Buyer", "SOLD")
         Execute("CREATE OR REPLACE FUNCTION t_dbrules_label(p_make text, p_suffix text) RETURNS TABLE (label text) AS 'SELECT p_make || ''-'' || p_suffix' LANGUAGE sql")
-        SetMapping("T_DBRULES", "InboundXml", "Out",
-                   "Vehicle/MakeCode", "TB*,rules,value,T_DBRULES,MAKE,vehicle_make",
-                   "Vehicle/Status", "IF*,status_note,CH,,vehicle_status,SOLD@HELD@OTHER,T_DBRULES,STATUS",
-                   "Vehicle/Label", "DB*,t_dbrules_label,vehicle_make,CS*X")
         Dim source = "<root><vehicle_make>FORD</vehicle_make><vehicle_status>sold</vehicle_status></root>"
 
-        Dim result = New BusinessRules().TransformVendorConfirmationXml(source, "T_DBRULES", "Out", "1", "InboundXml")
+        Dim result = Confirm("T_DBRULES", source,
+                             "Vehicle/MakeCode", "TB*,rules,value,T_DBRULES,MAKE,vehicle_make",
+                             "Vehicle/Status", "IF*,status_note,CH,,vehicle_status,SOLD@HELD@OTHER,T_DBRULES,STATUS",
+                             "Vehicle/Label", "DB*,t_dbrules_label,vehicle_make,CS*X")
 
         Assert.Equal("<DispositionStRq><Vehicle><MakeCode>FRD</MakeCode><Status>Sold To Buyer</Status><Label>FORD-X</Label></Vehicle></DispositionStRq>", result)
     End Sub

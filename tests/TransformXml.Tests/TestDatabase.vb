@@ -22,4 +22,10 @@ Module TestDatabase
         Next
     End Sub
 
+    ' Maps the sender's rows for schema InboundXml and path Out, then runs the confirmation.
+    Public Function Confirm(sender As String, source As String, ParamArray nameValuePairs() As String) As String
+        SetMapping(sender, "InboundXml", "Out", nameValuePairs)
+        Return New BusinessRules().TransformVendorConfirmationXml(source, sender, "Out", "1", "InboundXml")
+    End Function
+
 End Module

@@ -1,0 +1,19 @@
+Public Class ComposedRuleTests
+
+    <Fact>
+    Public Sub ComposedRulesAndAttributesFillTheirNodes()
+        Execute("DELETE FROM eai_transform_process_rule WHERE sender = @p0", "T_COMPOSED")
+        Execute("INSERT INTO eai_transform_process_rule (sender, action, process_name, process_value) VALUES (@p0, @p1, @p2, @p3)", "T_COMPOSED", "NAME", "John", "J01")
+        Dim source = "<root><name>John</name><last>Smith</last><plate>GHT6789a</plate></root>"
+
+        Dim result = Confirm("T_COMPOSED", source,
+                             "Vehicle/Plate", "plate",
+                             "Vehicle/Plate", "AT*,state||CS*,NC",
+                             "RootNodeAttribute", "source|||CS*,ESUR",
+                             "Vehicle/Owner", "MC*||CS*,CT*||CS*,last||CS*,-||CS*,name",
+                             "Vehicle/OwnerCode", "P#CTB*,rules,value,T_COMPOSED,NAME#Pname")
+
+        Assert.Equal("<DispositionStRq source=""ESUR""><Vehicle><Plate state=""NC"">GHT6789a</Plate><Owner>Smith-John</Owner><OwnerCode>J01</OwnerCode></Vehicle></DispositionStRq>", result)
+    End Sub
+
+End Class
