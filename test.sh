@@ -1,5 +1,6 @@
 #!/usr/bin/env bash
-# Builds and runs every test: loads the database afresh, then runs the xunit tests under Mono.
+# Builds and runs every test: loads the database afresh, runs the xunit tests under Mono, then
+# serves the web page and requests it.
 set -euo pipefail
 cd "$(dirname "$0")"
 export PATH="$PWD/stubs:$PATH"
@@ -10,6 +11,7 @@ dotnet test tests/TransformXml.Tests
 # logged by the program (it logs only its failures).
 log=$(mktemp)
 page=$(mktemp)
+trap 'rm -f "$log" "$page"' EXIT
 ./start.sh > "$log" 2>&1 &
 host=$!
 status=000
