@@ -2,8 +2,7 @@ Public Class ComposedRuleTests
 
     <Fact>
     Public Sub ComposedRulesAndAttributesFillTheirNodes()
-        Execute("DELETE FROM eai_transform_process_rule WHERE sender = @p0", "T_COMPOSED")
-        Execute("INSERT INTO eai_transform_process_rule (sender, action, process_name, process_value) VALUES (@p0, @p1, @p2, @p3)", "T_COMPOSED", "NAME", "John", "J01")
+        SetProcessRules("T_COMPOSED", "NAME", "John", "J01")
         Dim source = "<root><name>John</name><last>Smith</last><plate>GHT6789a</plate></root>"
 
         Dim result = Confirm("T_COMPOSED", source,

@@ -2,9 +2,9 @@ Public Class DatabaseRuleTests
 
     <Fact>
     Public Sub TableLookupConditionLookupAndStoredProcedureFillTheirNodes()
-        Execute("DELETE FROM eai_transform_process_rule WHERE sender = @p0", "T_DBRULES")
-        Execute("INSERT INTO eai_transform_process_rule (sender, action, process_name, process_value) VALUES (@p0, @p1, @p2, @p3)", "T_DBRULES", "MAKE", "FORD", "FRD")
-        Execute("INSERT INTO eai_transform_process_rule (sender, action, process_name, process_value) VALUES (@p0, @p1, @p2, @p3)", "T_DBRULES", "STATUS", "Sold To Buyer", "SOLD")
+        SetProcessRules("T_DBRULES",
+                        "MAKE", "FORD", "FRD",
+                        "STATUS", "Sold To Buyer", "SOLD")
         Execute("CREATE OR REPLACE FUNCTION t_dbrules_label(p_make text, p_suffix text) RETURNS TABLE (label text) AS 'SELECT p_make || ''-'' || p_suffix' LANGUAGE sql")
         Dim source = "<root><vehicle_make>FORD</vehicle_make><vehicle_status>sold</vehicle_status></root>"
 

@@ -22,6 +22,15 @@ Module TestDatabase
         Next
     End Sub
 
+    ' Replaces the sender's process rules with the given action / process_name / process_value triples.
+    Public Sub SetProcessRules(sender As String, ParamArray actionNameValueTriples() As String)
+        Execute("DELETE FROM eai_transform_process_rule WHERE sender = @p0", sender)
+        For i = 0 To actionNameValueTriples.Length - 1 Step 3
+            Execute("INSERT INTO eai_transform_process_rule (sender, action, process_name, process_value) VALUES (@p0, @p1, @p2, @p3)",
+                    sender, actionNameValueTriples(i), actionNameValueTriples(i + 1), actionNameValueTriples(i + 2))
+        Next
+    End Sub
+
     ' Maps the sender's rows for schema InboundXml and path Out, then runs the confirmation.
     Public Function Confirm(sender As String, source As String, ParamArray nameValuePairs() As String) As String
         SetMapping(sender, "InboundXml", "Out", nameValuePairs)
