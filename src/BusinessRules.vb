@@ -360,14 +360,14 @@ Public Class BusinessRules
             Dim rptNostr As String
             Try
                 ' The _RPTND suffix keeps repeated element names distinct while building, since
-                ' the lookups above go by tag name. Here it is stripped: "x_RPTND1>" becomes "x>"
-                ' in both start and end tags. Numbers are tried from 1 upward until no _RPTND text
-                ' remains.
+                ' the lookups above go by tag name. Here it is stripped from the tag names:
+                ' "x_RPTND1" becomes "x" in start, end and empty-element tags, with or without
+                ' attributes. Numbers are tried from 1 upward until no _RPTND text remains.
                 While ConfirmationXmlDoc.InnerXml.Contains("_RPTND")
                     rptNoint = rptNoint + 1
-                    rptNostr = "_RPTND" & rptNoint & ">"
-                    If (ConfirmationXmlDoc.InnerXml.Contains(rptNostr)) Then
-                        ConfirmationXmlDoc.InnerXml = ConfirmationXmlDoc.InnerXml.Replace(rptNostr, ">")
+                    rptNostr = "(?<=</?[^\s/<>]*)_RPTND" & rptNoint & "(?=[\s/>])"
+                    If (RegularExpressions.Regex.IsMatch(ConfirmationXmlDoc.InnerXml, rptNostr)) Then
+                        ConfirmationXmlDoc.InnerXml = RegularExpressions.Regex.Replace(ConfirmationXmlDoc.InnerXml, rptNostr, "")
                     End If
                 End While
                 If (Not (dispositionvalue = "")) Then

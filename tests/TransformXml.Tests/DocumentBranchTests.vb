@@ -24,9 +24,10 @@ Public Class DocumentBranchTests
                              "Claim/Number", "DC*,claim",
                              "Contact_RPTND1/Name", "name",
                              "Contact_RPTND2/Name", "last",
+                             "Contact_RPTND2", "AT*,type||CS*,work",
                              "Contact_RPTND3/Name", "phone")
 
-        Assert.Equal("<DispositionStRq><Dates><Pickup>2010-05-26T17:24:46.000</Pickup></Dates><Contact><Name>John</Name></Contact><Contact><Name>Smith</Name></Contact></DispositionStRq>", result)
+        Assert.Equal("<DispositionStRq><Dates><Pickup>2010-05-26T17:24:46.000</Pickup></Dates><Contact><Name>John</Name></Contact><Contact type=""work""><Name>Smith</Name></Contact></DispositionStRq>", result)
     End Sub
 
 End Class
