@@ -65,7 +65,7 @@ Public Class Mapper
                     dtToday = DateTime.Now
                     dtDate = zone.ToUniversalTime(dtToday)
                     tsOffset = dtDate - dtToday
-                    strOut = strOut & "-0" & tsOffset.Hours.ToString() & ":00"
+                    strOut = strOut & If(tsOffset < TimeSpan.Zero, "+", "-") & tsOffset.Duration().ToString("hh\:mm")
                 End If
             End If
 
@@ -107,6 +107,8 @@ Public Class Mapper
     Public Sub GetProcessRules(ByRef Sender As String, ByRef ProcessVal As String, ByRef ProcessAct As String, ByVal ProName As String)
 
         Dim DB As clsDBcalls
+        ProcessValue = Nothing
+        ProcessName = Nothing
         Try
 
             DB = New clsDBcalls()
@@ -313,6 +315,7 @@ Public Class Mapper
                     ' Check if Sender value exists
                     strRet = xDOC.SelectSingleNode("//" & strElem(5)).InnerText
                 Catch ex As Exception
+                    strRet = ""
                 End Try
 
                 If strCheck <> strElem(3) Then
@@ -712,7 +715,9 @@ Public Class Mapper
                 ' Perform check to see if there's actually storage position set for the 
                 ' element with the asterisk value.
                 If xIdx <> "" Then
-                    strPath2(i) = strConcat.ToString.Replace(xIdx, sPath(xIdx).Split("*")(i))
+                    Dim sSeg As String() = strConcat.ToString.Split("/")
+                    sSeg(xIdx) = sPath(xIdx).Split("*")(i)
+                    strPath2(i) = String.Join("/", sSeg)
                 End If
 
             Next
@@ -728,12 +733,13 @@ Public Class Mapper
     Public Function ReturnSplitSpecificValue(ByRef xDOC As Xml.XmlDocument, ByRef xPath As String)
         Dim strVal As String
         Dim strOut As Object = String.Empty
-        Dim snodeVal As String = xDOC.SelectSingleNode("//" & xPath.Split(",")(1)).InnerXml
+        Dim snodeVal As String
 
         Try
             log = New clsLog4Net
+            snodeVal = xDOC.SelectSingleNode("//" & xPath.Split(",")(1)).InnerXml
             If snodeVal <> "" Then
-                If snodeVal.Contains("|") Then
+                If snodeVal.Contains(xPath.Split(",")(2)) Then
                     strVal = snodeVal.Split(xPath.Split(",")(2))(xPath.Split(",")(3) - 1)
 
                     strOut = strVal
@@ -790,7 +796,7 @@ Public Class Mapper
     Public Function ValidateErrorMessage(ByRef xDOC As Xml.XmlDocument, ByRef xPath As String)
 
         Dim strOut As Object = String.Empty
-        Dim strData As String = xDOC.SelectSingleNode("//" & xPath.Split(",")(1)).InnerXml
+        Dim strData As String
 
         Try
             log = New clsLog4Net
@@ -798,6 +804,7 @@ Public Class Mapper
                 Dim strError As XmlNode = xDOC.SelectSingleNode("//transactionError")
                 strError.ParentNode.RemoveChild(strError)
             Else
+                strData = xDOC.SelectSingleNode("//" & xPath.Split(",")(1)).InnerXml
                 strOut = strData
             End If
         Catch ex As Exception
@@ -1573,7 +1580,7 @@ Public Class Mapper
             xmlattribIssDate = xmlDoc.ChildNodes(0).OwnerDocument.CreateAttribute(strAttr)
             xmlattribIssDate.Value = strValAttr
 
-            xmlDoc.ChildNodes(0).Attributes.Append(xmlattribIssDate)
+            xmlDoc.DocumentElement.Attributes.Append(xmlattribIssDate)
 
         Catch ex As Exception
             If log Is Nothing Then

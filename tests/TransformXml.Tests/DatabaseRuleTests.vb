@@ -14,6 +14,13 @@ Public Class DatabaseRuleTests
                              "Vehicle/Label", "DB*,t_dbrules_label,vehicle_make,CS*X")
 
         Assert.Equal("<DispositionStRq><Vehicle><MakeCode>FRD</MakeCode><Status>Sold To Buyer</Status><Label>FORD-X</Label></Vehicle></DispositionStRq>", result)
+
+        ' A lookup that finds no row gives no value, also after one that found a row.
+        Dim doc As New Xml.XmlDocument
+        doc.LoadXml(source)
+        Dim mapper As New Mapper
+        Assert.Equal("FRD", mapper.ReturnValueFromTable(doc, "TB*,rules,value,T_DBRULES,MAKE,vehicle_make"))
+        Assert.Equal("", mapper.ReturnValueFromTable(doc, "TB*,rules,value,T_DBRULES,MAKE,vehicle_status"))
     End Sub
 
 End Class

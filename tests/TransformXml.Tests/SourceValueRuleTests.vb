@@ -33,7 +33,7 @@ Public Class SourceValueRuleTests
         Assert.Equal("ABC", value("An"))
         Assert.Equal("John Mr Smith ", value("Aa"))
         Assert.Equal("ESUR", value("Constant"))
-        Assert.Matches("^\d{4}-\d\d-\d\dT\d\d:\d\d:\d\d-0-?\d+:00$", value("Time"))
+        Assert.Matches("^\d{4}-\d\d-\d\dT\d\d:\d\d:\d\d[+-]\d\d:\d\d$", value("Time"))
         Assert.True(Guid.TryParse(value("Guid"), Nothing))
         Assert.Equal("GHX6789", value("Tr"))
         Assert.Equal("789a", value("Tm"))
