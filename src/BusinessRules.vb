@@ -28,7 +28,7 @@ Public Class BusinessRules
         Dim SiblingSplit As Integer
         Dim dbCalls As EAI_Utils.clsDBcalls
         Dim row As DataRow
-        Dim Siblintting As Integer
+        Dim SiblingPathCount As Integer
         Dim strMappingQuery As String
         Dim XPath As String
         Dim ParentName As String
@@ -80,18 +80,18 @@ Public Class BusinessRules
                     ' gives "a/b$c/d".
                     If XPath.Contains("SP*") Then
                         SiblingPath = FunctionToCheckNodeValue(XPath, 3)
-                        Siblintting = 2
+                        SiblingPathCount = 2
                     Else
                         SiblingPath = ""
                         ' strCT is Nothing, which is 0 for Integer. A value like "XX*,a/b" yields
                         ' "a/b", and a value without a prefix yields the text before its first
                         ' comma.
                         XPath = FunctionToCheckNodeValue(XPath, Nothing)
-                        Siblintting = 1
+                        SiblingPathCount = 1
                     End If
-                    For SidingCount = 1 To Siblintting
+                    For SiblingPathNumber = 1 To SiblingPathCount
                         If row("process_name").ToString().Contains("SP*") Then
-                            XPath = SiblingPath.Split("$")(SidingCount - 1) 'get the Xpath from multiple paths
+                            XPath = SiblingPath.Split("$")(SiblingPathNumber - 1) 'get the Xpath from multiple paths
                         End If
                         SiblingSplit = XPath.Split("/").Length
                         ' A single-segment path that is not a special keyword becomes a direct
@@ -238,7 +238,7 @@ Public Class BusinessRules
                                     Dim xv As XmlAttribute = ConfirmationXmlDoc.ChildNodes(0).OwnerDocument.CreateAttribute(SiblingValue1(0))
                                     xv.Value = (FunctionToChooseFunction(ModifiedConfirmationXmlDoc, SiblingValue1(1)))
                                     ConfirmationXmlDoc.ChildNodes(0).Attributes.Append(xv)
-                                ElseIf (SiblingValue.StartsWith("AT*") And SiblingSplit = "1") Then
+                                ElseIf (SiblingValue.StartsWith("AT*") And SiblingSplit = 1) Then
                                     Try
                                         Dim mulChildArray As String() = {
                                             "||"
@@ -301,10 +301,10 @@ Public Class BusinessRules
                                 ' Strips the last segment to get the parent path. Example: "a/b/c"
                                 ' has length 5 and last segment length 1, so Remove(3) leaves
                                 ' "a/b".
-                                Dim xvv = XPath.Remove((XPath.Length) - (XPath.Split("/")(XPath.Split("/").Length - 1).Length) - 1)
-                                If (ConfirmationXmlDoc.SelectNodes("//" & xvv).Item(0).InnerXml = "" Or XPath.Contains("_RPTND") Or SiblingValue.StartsWith("DC*")) Then
+                                Dim ParentPath = XPath.Remove((XPath.Length) - (XPath.Split("/")(XPath.Split("/").Length - 1).Length) - 1)
+                                If (ConfirmationXmlDoc.SelectNodes("//" & ParentPath).Item(0).InnerXml = "" Or XPath.Contains("_RPTND") Or SiblingValue.StartsWith("DC*")) Then
                                     Dim nextdecprnode As XmlNode
-                                    nextdecprnode = ConfirmationXmlDoc.SelectSingleNode("//" & xvv)
+                                    nextdecprnode = ConfirmationXmlDoc.SelectSingleNode("//" & ParentPath)
                                     nextdecprnode.ParentNode.RemoveChild(nextdecprnode)
                                 End If
 

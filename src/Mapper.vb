@@ -615,8 +615,6 @@ Public Class Mapper
 
             For Each ss As String() In al
 
-                iSize = New Integer
-
                 iSize = ss.Length
 
                 If sIf.Length <> xPath.Split(",")(3) Then
@@ -1574,13 +1572,13 @@ Public Class Mapper
 
         Dim strOut As Object = String.Empty
         Dim strAttr As String = xPath.Split("|")(0).Split(",")(1)
-        Dim xmlattribIssDate As XmlAttribute
+        Dim xmlattrib As XmlAttribute
 
         Try
-            xmlattribIssDate = xmlDoc.ChildNodes(0).OwnerDocument.CreateAttribute(strAttr)
-            xmlattribIssDate.Value = strValAttr
+            xmlattrib = xmlDoc.ChildNodes(0).OwnerDocument.CreateAttribute(strAttr)
+            xmlattrib.Value = strValAttr
 
-            xmlDoc.DocumentElement.Attributes.Append(xmlattribIssDate)
+            xmlDoc.DocumentElement.Attributes.Append(xmlattrib)
 
         Catch ex As Exception
             If log Is Nothing Then
